@@ -13,7 +13,7 @@ Public Class IesLogService
         Dim FullFiles() As String =
             My.Computer.FileSystem.GetFiles(LogPath, FileIO.SearchOption.SearchTopLevelOnly, FileMask).ToArray()
         For Each TestFileName As String In FullFiles
-            Dim FileName As String = TestFileName.Substring(TestFileName.LastIndexOf("\"c) + 1)
+            Dim FileName As String = IO.Path.GetFileName(TestFileName)
             ' The name must end in a ten-character date plus four more characters, e.g.
             ' "xyz_yyyy-MM-dd.log". Shorter names or non-digit parts throw and stop the whole
             ' cleanup.
@@ -29,7 +29,7 @@ Public Class IesLogService
             If FileDate.CompareTo(Now) < 0 Then
                 ' Adds to the caller's count instead of resetting it.
                 NumFilesKilled += 1
-                My.Computer.FileSystem.DeleteFile(LogPath & "\" & FileName)
+                My.Computer.FileSystem.DeleteFile(IO.Path.Combine(LogPath, FileName))
             End If
         Next
     End Sub

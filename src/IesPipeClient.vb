@@ -54,7 +54,7 @@ Public Class IesPipeClient
 
     Public Sub New(ByVal PipeName As String)
         mPipeName = PipeName
-        CmdPipe = New NamedPipeClientStream("localhost", mPipeName, PipeDirection.InOut, PipeOptions.Asynchronous)
+        CmdPipe = New NamedPipeClientStream(".", mPipeName, PipeDirection.InOut, PipeOptions.Asynchronous)
 
         CmdWriter = New StreamWriter(CmdPipe)
         AnswerReader = New StreamReader(CmdPipe)

@@ -121,11 +121,11 @@ Public Class clComInterfaceTcp : Inherits clComInterface
                 If DoCmdLog Then
                     ' An existing file is appended to, so earlier sessions of the same day are
                     ' kept.
-                    If My.Computer.FileSystem.FileExists(CmdLogPath & "\" & CmdLogFileName) Then
-                        CmdLogger = New IO.StreamWriter(CmdLogPath & "\" & CmdLogFileName, True)
+                    If My.Computer.FileSystem.FileExists(IO.Path.Combine(CmdLogPath, CmdLogFileName)) Then
+                        CmdLogger = New IO.StreamWriter(IO.Path.Combine(CmdLogPath, CmdLogFileName), True)
                         CmdLogger.WriteLine("* Interface opened *")
                     Else
-                        CmdLogger = New IO.StreamWriter(CmdLogPath & "\" & CmdLogFileName)
+                        CmdLogger = New IO.StreamWriter(IO.Path.Combine(CmdLogPath, CmdLogFileName))
                         CmdLogger.WriteLine("* Interface opened *")
                     End If
                 End If
