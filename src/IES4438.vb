@@ -448,6 +448,47 @@ Public Class IES4438
     End Sub
 #End Region
 
+#Region "GUI Status Stuff"
+
+    ''' <summary>
+    ''' The command buttons send their own text, for example "CLMP03", to this lamp.
+    ''' </summary>
+    Private Sub CmdButton_Click(sender As Object, e As EventArgs) Handles Button1.Click, Button2.Click, Button3.Click,
+            Button4.Click, Button5.Click, Button6.Click, Button7.Click, Button8.Click, Button9.Click, Button10.Click,
+            Button12.Click, Button13.Click, Button14.Click
+        SendFromGui(DirectCast(sender, Button).Text)
+    End Sub
+
+    Private Sub Button11_Click(sender As Object, e As EventArgs) Handles Button11.Click
+        ' The same off command that SetLight builds.
+        SendFromGui(Configuration.CmdFullLight.Substring(0, 4) & "00")
+    End Sub
+
+    Private Sub Button15_Click(sender As Object, e As EventArgs) Handles Button15.Click
+        Dim ans As String = SendFromGui("GSTS")
+        If ans Is Nothing Then Exit Sub
+        ' Parsed by the same callback as the status polls of UpdateStatus.
+        CmdCompletionCallback(New IesComJob With {.Cmd = "#" & Me.Serial & "GSTS" & vbLf, .Answer = ans,
+                                                  .ErrStr = "", .ProcessTag = &H64, .TimeStamp = Now})
+        Label1.Text = mStatus.LightLevel.ToString
+        Label2.Text = mStatus.Temperature.ToString
+        Label3.Text = If(mStatus.IsAnyError, "Error", If(mStatus.IsAnyWarning, "Warning", "OK"))
+    End Sub
+
+    ''' <summary>
+    ''' Adds the answer, or errs when the command failed, as a line to TextBox3. Returns Nothing on
+    ''' failure.
+    ''' </summary>
+    Private Function SendFromGui(Cmd As String) As String
+        Dim ans As String = ""
+        Dim errs As String = ""
+        ComInterface.RemoteCmd("#" & Me.Serial & Cmd & vbLf, ans, errs)
+        TextBox3.AppendText(If(errs = "", ans, errs) & vbCrLf)
+        Return If(errs = "", ans, Nothing)
+    End Function
+
+#End Region
+
 #Region "GUI Config Stuff"
 
     Private Sub Button25_Click(sender As Object, e As EventArgs) Handles Button25.Click

@@ -12,4 +12,19 @@ Public Class ControlTests
         Next
         Assert.Equal({"Full ButtonFull", "Medium ButtonMed", "Low ButtonLow", "Off ButtonOff"}, Heard)
     End Sub
+
+    <Fact>
+    Public Sub Ies4438StatusTabSendsItsCommandsAndShowsTheStatus()
+        Using R As New Rig()
+            Dim Lamp = DirectCast(R.Lamp("4438"), IES4438)
+            Rig.StandInLamp("4438").Temperature = 42
+            Rig.Click(Lamp, "Button3")
+            Assert.Equal("OK", Rig.Find(Of TextBox)(Lamp, "TextBox3").Text.Trim())
+            Assert.Equal(3, Rig.StandInLamp("4438").Level)
+            Rig.Click(Lamp, "Button15")
+            Assert.Equal({"Full", "42", "OK"}, {"Label1", "Label2", "Label3"}.Select(Function(N) Rig.Find(Of Label)(Lamp, N).Text))
+            Rig.Click(Lamp, "Button11")
+            Assert.Equal(0, Rig.StandInLamp("4438").Level)
+        End Using
+    End Sub
 End Class
