@@ -955,13 +955,13 @@ Public Class Ies4432
             End If
             ' A transport success clears the error even if the answer then turns out too short.
             mHasCommunicationError = False
+            If Result.StartsWith("ERR") Then ' answer for unplugged!
+                BatInfo = Nothing
+                Exit Sub
+            End If
             If Result.Length < 4 Then
                 'To short (incomplete) answer from modul, no data to get
                 mHasCommunicationError = True
-                Exit Sub
-            End If
-            If Result.StartsWith("ERR") Then ' answer for unplugged!
-                BatInfo = Nothing
                 Exit Sub
             ElseIf Result.Length >= 40 Then
                 BatInfo = New Byte(19) {}

@@ -49,7 +49,9 @@ Friend Class Rig
             Case "4416" : L = New Ies4416(P)
             Case Else : L = New Ies4432(P)
         End Select
-        StandIn.Lamps(P.Serial) = New Stubs.Lamp(Model, P.Serial)
+        SyncLock StandIn.Lamps
+            StandIn.Lamps(P.Serial) = New Stubs.Lamp(Model, P.Serial)
+        End SyncLock
         L.Log = Sub(Level, Message) Logged.Add(Message)
         L.ComInterface = If(Ci, If(Model = "4438" OrElse Model = "4432", CType(Tcp, clComInterface), Udp))
         L.Selected = True
@@ -87,6 +89,15 @@ Friend Class Rig
     Public Shared Function Find(Of T As Control)(Owner As Control, Name As String) As T
         Return DirectCast(Owner.Controls.Find(Name, True)(0), T)
     End Function
+
+    ''' <summary>Clicks as Click does, while a timer closes the message boxes that the click opens.</summary>
+    Public Shared Sub ClickClosingMessageBoxes(Owner As Form, Name As String)
+        Dim Closer As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler Closer.Tick, Sub() Application.OpenForms.OfType(Of Form).Where(Function(F) F IsNot Owner).ToList().ForEach(Sub(F) F.Close())
+        Closer.Start()
+        Click(Owner, Name)
+        Closer.Stop()
+    End Sub
 
     Public Shared Function TempDir() As String
         Return IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
