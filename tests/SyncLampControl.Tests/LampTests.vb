@@ -1,9 +1,9 @@
 Public Class LampTests
+    Public Shared ReadOnly Property Models As IEnumerable(Of Object()) =
+        {"4438", "4412", "4416", "4432"}.Select(Function(Model) New Object() {Model})
+
     <Theory>
-    <InlineData("4438")>
-    <InlineData("4412")>
-    <InlineData("4416")>
-    <InlineData("4432")>
+    <MemberData(NameOf(Models))>
     Public Sub IdentifyAnswersWithTheModel(Model As String)
         Using R As New Rig()
             Dim Lamp = R.Lamp(Model)
@@ -17,10 +17,7 @@ Public Class LampTests
     End Sub
 
     <Theory>
-    <InlineData("4438")>
-    <InlineData("4412")>
-    <InlineData("4416")>
-    <InlineData("4432")>
+    <MemberData(NameOf(Models))>
     Public Sub SetLightThenUpdateStatusShowsTheLevelAndTemperature(Model As String)
         Using R As New Rig()
             Dim Lamp = R.Lamp(Model)
@@ -35,10 +32,7 @@ Public Class LampTests
     End Sub
 
     <Theory>
-    <InlineData("4438")>
-    <InlineData("4412")>
-    <InlineData("4416")>
-    <InlineData("4432")>
+    <MemberData(NameOf(Models))>
     Public Sub BroadcastCmdOfEachModelSwitchesEveryLamp(Model As String)
         Using R As New Rig()
             Dim Lamp = R.Lamp(Model)
@@ -107,10 +101,7 @@ Public Class LampTests
     End Sub
 
     <Theory>
-    <InlineData("4438")>
-    <InlineData("4412")>
-    <InlineData("4416")>
-    <InlineData("4432")>
+    <MemberData(NameOf(Models))>
     Public Sub LightCommandsAreDroppedUntilTheCommunicationErrorIsCleared(Model As String)
         Using R As New Rig()
             Dim Lamp = R.Lamp(Model)

@@ -82,8 +82,7 @@ Friend Class Rig
 
     ''' <summary>Clicks a control of a form or user control by its designer name.</summary>
     Public Shared Sub Click(Owner As Control, Name As String)
-        Dim Target As Control = Owner.Controls.Find(Name, True)(0)
-        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Target, {EventArgs.Empty})
+        GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Find(Of Control)(Owner, Name), {EventArgs.Empty})
     End Sub
 
     Public Shared Function Find(Of T As Control)(Owner As Control, Name As String) As T
