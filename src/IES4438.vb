@@ -145,10 +145,10 @@ Public Class IES4438
                 mStatus.IsConfigurationFailed = False
             ElseIf NewConfiguration.ConfigurationMethod = Ies4438Config.ConfigMethods.SendAndApply Then
                 Dim dummy As String = ""
-                ' Error text from the write lands in dummy and does not affect the flag set on the
-                ' next line.
+                ' A write that fails or times out leaves its error text in dummy and flags the
+                ' configuration as failed.
                 SetParams(Configuration, dummy)
-                mStatus.IsConfigurationFailed = False
+                mStatus.IsConfigurationFailed = (dummy <> "")
             Else
 
             End If
@@ -494,8 +494,12 @@ Public Class IES4438
     Private Sub Button25_Click(sender As Object, e As EventArgs) Handles Button25.Click
         'Lese die Konfiguration ein und zeige diese im GUI an
         Dim errs As String = ""
-        ' A malformed answer throws inside ReadConfig, so the GUI is not updated.
+        ' A failed read or a malformed answer is shown, and the GUI is not updated.
         ReadConfig(errs)
+        If errs <> "" Then
+            MsgBox("Error: " & errs, MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
         ShowConfigInGui()
     End Sub
 
@@ -505,8 +509,12 @@ Public Class IES4438
         Dim ans As String = ""
         ComInterface.RemoteCmd("#" & mIniParams.Serial & "RDCF" & vbLf, ans, errs)
         ' The answer is read at fixed offsets, skipping the two version characters, so it must
-        ' hold at least 40 hex characters; a shorter or empty answer throws from Substring before
-        ' any field after the failing one is set. errs is not consulted before parsing.
+        ' hold at least 40 hex characters. A failed read, or a shorter or non-hex answer, is
+        ' reported in errs and leaves Configuration as it was.
+        If errs = "" AndAlso (ans.Length < 40 OrElse Not ans.Substring(0, 40).All(AddressOf Uri.IsHexDigit)) Then
+            errs = "CFGER Config answer is short or not hex: " & ans
+        End If
+        If errs <> "" Then Exit Sub
         Configuration.SyncMode = UShort.Parse(ans.Substring(2, 4), Globalization.NumberStyles.AllowHexSpecifier)
         Configuration.MainPeriod = UShort.Parse(ans.Substring(6, 4), Globalization.NumberStyles.AllowHexSpecifier)
         Configuration.MultipulsePeriod = UShort.Parse(ans.Substring(10, 4), Globalization.NumberStyles.AllowHexSpecifier)
@@ -558,8 +566,13 @@ Public Class IES4438
     Private Sub Button28_Click(sender As Object, e As EventArgs) Handles Button28.Click
         Dim errs As String = ""
 
-        ' If parsing throws here, nothing is written to the lamp.
-        GetConfigFromGui()
+        ' If an entry is invalid, the reason is shown and nothing is written to the lamp.
+        Try
+            GetConfigFromGui()
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+            Exit Sub
+        End Try
 
         WriteConfig(errs)
         ' STCF is sent whenever the box is checked, whatever WriteConfig left in errs.
@@ -571,6 +584,15 @@ Public Class IES4438
 
     Private Sub GetConfigFromGui()
         'Uebernimmt die aktuelle Konfiguration aus dem GUI ins Configuration-Objekt
+        ' Values are parsed as decimal: 0 to 65535 for periods, delay and width, and 0 to 255 for
+        ' the byte fields. Every entry is checked before any field is assigned, so an empty or
+        ' out-of-range one throws and changes nothing.
+        Dim WordValue As UShort, ByteValue As Byte
+        If Not ({TextBox21, TextBox22, TextBox23, TextBox24}.All(Function(T) UShort.TryParse(T.Text, WordValue)) AndAlso
+                {TextBox25, TextBox26, TextBox27}.All(Function(T) Byte.TryParse(T.Text, ByteValue)) AndAlso
+                Byte.TryParse(TextBox28.Text, Globalization.NumberStyles.AllowHexSpecifier, Nothing, ByteValue)) Then
+            Throw New Exception("4438 config error: An entry is empty or out of range.")
+        End If
         If RadioButton1.Checked Then
             Configuration.SyncMode = Ies4438Config.SyncModes.FollowEdge
         ElseIf RadioButton2.Checked Then
@@ -583,9 +605,6 @@ Public Class IES4438
             Throw New Exception("4438 config error: Unknown Light Mode.")  'Light mode not allowed/no radio button checked
         End If
 
-        ' Values are parsed as decimal: 0 to 65535 for periods, delay and width, and 0 to 255 for
-        ' the byte fields. An empty or out-of-range entry throws and leaves the fields already
-        ' assigned changed.
         Configuration.MainPeriod = UShort.Parse(TextBox21.Text)
         Configuration.MultipulsePeriod = UShort.Parse(TextBox22.Text)
         Configuration.PulseDelay = UShort.Parse(TextBox23.Text)

@@ -351,8 +351,11 @@ Public Class Ies4412
                 ComJob.Status = eComJobStatus.Idle
             End If
         Catch ex As Exception
-            ' Parse exceptions are only logged here. The job is not set back to Idle on this path.
+            ' A parse exception, such as a status answer that is not hex, flags the error like a
+            ' failed job.
             Log.Invoke(2, "Exception in Lamp-CmdCallback: " & ex.Message & Chr(13) & Chr(10))
+            mHasCommunicationError = True
+            ComJob.Status = eComJobStatus.Idle
         End Try
     End Sub
 
@@ -419,8 +422,10 @@ Public Class Ies4412
         Dim ans As String = ""
         Dim errs As String = ""
 
-        ComInterface.RemoteCmd("#" & Serial & "RDCF", ans, errs)
-        If errs <> "" Then
+        ComInterface.RemoteCmd("#" & Serial & "RDCF" & vbLf, ans, errs)
+        ' An answer that does not start with two hex chars, such as "ERR" or an empty one, flags
+        ' an error like a failed read.
+        If errs <> "" OrElse ans.Length < 2 OrElse Not ans.Substring(0, 2).All(AddressOf Uri.IsHexDigit) Then
             mHasCommunicationError = True
         Else
             ' The first two hex chars give the data length, and only 0x1B (27) is accepted. Any
@@ -429,6 +434,9 @@ Public Class Ies4412
             If Datalen <> &H1B Then
                 mHasCommunicationError = True
                 MsgBox("Controller config data block is incompatible with this software revision.")
+            ElseIf ans.Length < 54 OrElse Not ans.Substring(0, 54).All(AddressOf Uri.IsHexDigit) Then
+                ' A short or non-hex block flags an error and leaves DeviceConfig as it was.
+                mHasCommunicationError = True
             Else
                 ' Ofs skips the two-char length prefix. Each Byte field takes 2 hex chars and each
                 ' UInt16 takes 4, so SyncDelay0 sits at chars 8-11 and the answer needs at least

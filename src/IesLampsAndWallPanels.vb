@@ -348,8 +348,8 @@ Public Class Ies4416
                             mHasCommunicationError = True
                             Exit Sub
                         End If
-                        ' A non-hex prefix throws here. The outer Catch logs it and no status
-                        ' field is updated.
+                        ' A non-hex prefix throws here. The outer Catch logs it and flags the
+                        ' error, and no status field is updated.
                         Dim FatStatus As UShort = UShort.Parse(ComJob.Answer.Substring(0, 4), System.Globalization.NumberStyles.AllowHexSpecifier)
 
                         Dim i8 As Byte
@@ -392,6 +392,8 @@ Public Class Ies4416
             End If
         Catch ex As Exception
             Log.Invoke(2, "Exception in Lamp-CmdCallback: " & ex.Message & vbCrLf)
+            mHasCommunicationError = True
+            ComJob.Status = eComJobStatus.Idle
         End Try
     End Sub
 
@@ -437,15 +439,18 @@ Public Class Ies4416
         If ErrMsg <> "" OrElse Result <> "OK" Then mHasCommunicationError = True
     End Sub
     ''' <summary>
-    ''' Filled only by ReadConfig. A failed read or a rejected version leaves every field as it was.
+    ''' Filled only by ReadConfig. A failed read, a short or non-hex block or a rejected version
+    ''' leaves every field as it was.
     ''' </summary>
     Dim DeviceConfig As tConfig4416
 
     Public Sub ReadConfig()
         Dim Result As String = ""
         Dim ErrMsg As String = ""
-        ComInterface.RemoteCmd("#" & Serial & "RDCF", Result, ErrMsg)
-        If ErrMsg <> "" Then
+        ComInterface.RemoteCmd("#" & Serial & "RDCF" & vbLf, Result, ErrMsg)
+        ' An answer that does not start with two hex characters, such as "ERR", counts as a
+        ' failed read.
+        If ErrMsg <> "" OrElse Result.Length < 2 OrElse Not Result.Substring(0, 2).All(AddressOf Uri.IsHexDigit) Then
             mHasCommunicationError = True
             Exit Sub
         End If
@@ -455,6 +460,10 @@ Public Class Ies4416
         If Version <> 27 Then
             mHasCommunicationError = True
             MsgBox("Controller config data block is incompatible with this software revision.")
+            Exit Sub
+        End If
+        If Result.Length < 54 OrElse Not Result.Substring(0, 54).All(AddressOf Uri.IsHexDigit) Then
+            mHasCommunicationError = True
             Exit Sub
         End If
         ' Offset skips the two version characters. Each Byte takes 2 hex chars and each UShort
@@ -699,9 +708,10 @@ Public Class Ies4432
                     mHasCommunicationError = True
                 Else
                     Dim RemoteValue As Integer
-                    ' The first four hex characters are the remote pulse width. A match does not
-                    ' clear an earlier IsConfigurationFailed.
-                    If Integer.TryParse(Result.Substring(0, 4), Globalization.NumberStyles.AllowHexSpecifier, Nothing, RemoteValue) Then
+                    ' The first four hex characters are the remote pulse width; a shorter answer,
+                    ' such as "ERR", flags the error. A match does not clear an earlier
+                    ' IsConfigurationFailed.
+                    If Result.Length >= 4 AndAlso Integer.TryParse(Result.Substring(0, 4), Globalization.NumberStyles.AllowHexSpecifier, Nothing, RemoteValue) Then
                         If Configuration.PulseWidth <> RemoteValue Then
                             mStatus.IsConfigurationFailed = True
                         End If

@@ -101,9 +101,15 @@ Public Class fFcpDialog
         Dim reader As StreamReader = New StreamReader(OpenFileDialog1.FileName)
         Dim xmlreader As XmlSerializer = New XmlSerializer(GetType(FCP()))
         ' The loaded file replaces the whole list, and its Id values are shown unchanged until the
-        ' grid is read back.
-        Me.FcpList = DirectCast(xmlreader.Deserialize(reader), FCP())
-        reader.Close()
+        ' grid is read back. A file that is not an FCP list is reported and changes nothing.
+        Try
+            Me.FcpList = DirectCast(xmlreader.Deserialize(reader), FCP())
+        Catch ex As Exception
+            MsgBox("Failed: " + ex.Message)
+            Exit Sub
+        Finally
+            reader.Close()
+        End Try
 
         PutFcpListToGui()
     End Sub
@@ -257,11 +263,15 @@ Public Class fFcpDialog
             End If
             FcpList(i).Id = CByte(i)
             ' The answer holds condition (2), period (4), frames requested (4) and frame counter
-            ' (8) hex digits, 18 in total, with no index. A shorter answer makes Substring throw.
+            ' (8) hex digits, 18 in total, with no index. A shorter answer, such as "ERR", fails.
+            If Answer.Length < 18 Then
+                MsgBox("Failed: " + Answer)
+                Exit Sub
+            End If
             FcpList(i).Condition = Byte.Parse(Answer.Substring(0, 2), NumberStyles.AllowHexSpecifier)
             FcpList(i).FramePeriod = UShort.Parse(Answer.Substring(2, 4), NumberStyles.AllowHexSpecifier)
             FcpList(i).FramesRequested = UShort.Parse(Answer.Substring(6, 4), NumberStyles.AllowHexSpecifier)
-            FcpList(i).FrameCounter = CUInt(Integer.Parse(Answer.Substring(10, 8), NumberStyles.AllowHexSpecifier))
+            FcpList(i).FrameCounter = UInteger.Parse(Answer.Substring(10, 8), NumberStyles.AllowHexSpecifier)
         Next
 
         PutFcpListToGui()

@@ -10,6 +10,10 @@ Public Class ConfigTests
             Assert.Equal("12" & "0001" & "03E8" & "03E8" & "0000" & "01F4" & "01" & "1E" & "00" & "00" & "0000" & "0000" & "00",
                          Rig.StandInLamp("4438").Config)
             Assert.False(Lamp.Status.IsConfigurationFailed)
+            ' A write that gets no answer flags the configuration as failed.
+            Dim Unserved As New IES4438(New IniParams With {.Model = "4438", .Serial = "0909"}) With {.ComInterface = R.Tcp}
+            Unserved.ConfigFromXml = ToXml(New Ies4438Config With {.ConfigurationMethod = Ies4438Config.ConfigMethods.SendAndApply})
+            Assert.True(Unserved.Status.IsConfigurationFailed)
         End Using
     End Sub
 
@@ -60,20 +64,43 @@ Public Class ConfigTests
             Rig.Click(Lamp, "Button28")
             Assert.Equal("0258", StandInLamp.Config.Substring(18, 4))
             Assert.Contains("#0101STCF", Rig.StandInLog.ToString())
+            ' A short answer is reported and leaves the tab and the configuration as they were.
+            StandInLamp.Config = "1200"
+            Rig.ClickClosingMessageBoxes(Lamp, "Button25")
+            Assert.Equal("2000", Rig.Find(Of TextBox)(Lamp, "TextBox21").Text)
+            ' So is an empty entry, and nothing is written.
+            Rig.Find(Of TextBox)(Lamp, "TextBox21").Text = "1000"
+            Rig.Find(Of TextBox)(Lamp, "TextBox25").Text = ""
+            Rig.ClickClosingMessageBoxes(Lamp, "Button28")
+            Assert.Equal(2000US, Lamp.Configuration.MainPeriod)
+            Assert.Equal("1200", StandInLamp.Config)
         End Using
     End Sub
 
     <Theory>
     <InlineData("4412")>
     <InlineData("4416")>
-    Public Sub ReadConfigFillsTheBlock(Model As String)
+    Public Sub ReadConfigFillsTheBlockAndFlagsAShortOrErrorAnswer(Model As String)
         Using R As New Rig()
-            Dim Lamp = R.Lamp(Model)
-            Rig.StandInLamp(Model).Config = "1B" & "010132" & "0000" & "0123" & "0000" & "00FA" & "0000" & "00FA" & New String("0"c, 20) & "07"
-            CObj(Lamp).ReadConfig()
-            Dim Block = Lamp.GetType().GetField("DeviceConfig", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Lamp)
-            Assert.Equal({&H123, 7}, {CInt(Block.SyncPulseWidth0), CInt(Block.SpecialFunctionSettings)})
-            Assert.False(Lamp.HasCommunicationError)
+            Dim Lamp As IesLamp = Nothing
+            Dim Block = Function()
+                            Dim B = Lamp.GetType().GetField("DeviceConfig", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Lamp)
+                            Return {CInt(B.SyncPulseWidth0), CInt(B.SpecialFunctionSettings)}
+                        End Function
+            For Each Ci As clComInterface In {R.Tcp, R.Udp}
+                Lamp = R.Lamp(Model, Ci)
+                Rig.StandInLamp(Model).Config = "1B" & "010132" & "0000" & "0123" & "0000" & "00FA" & "0000" & "00FA" & New String("0"c, 20) & "07"
+                CObj(Lamp).ReadConfig()
+                Assert.Equal({&H123, 7}, Block())
+                Assert.False(Lamp.HasCommunicationError)
+            Next
+            ' An error or short answer flags the error and leaves the block as it was.
+            For Each Answer In {"ERR", "1B0101"}
+                Rig.StandInLamp(Model).Config = Answer
+                CObj(Lamp).ReadConfig()
+                Assert.True(Lamp.HasCommunicationError)
+                Assert.Equal({&H123, 7}, Block())
+            Next
         End Using
     End Sub
 

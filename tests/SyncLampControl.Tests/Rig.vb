@@ -89,10 +89,22 @@ Friend Class Rig
         Return DirectCast(Owner.Controls.Find(Name, True)(0), T)
     End Function
 
-    ''' <summary>Clicks as Click does, while a timer closes the message boxes that the click opens.</summary>
-    Public Shared Sub ClickClosingMessageBoxes(Owner As Form, Name As String)
+    ''' <summary>
+    ''' Clicks as Click does, while a timer closes the message boxes that the click opens and
+    ''' answers a file dialog with FileName, as a person types it and presses Open.
+    ''' </summary>
+    Public Shared Sub ClickClosingMessageBoxes(Owner As Control, Name As String, Optional FileName As String = Nothing)
         Dim Closer As New Windows.Forms.Timer With {.Interval = 200}
-        AddHandler Closer.Tick, Sub() Application.OpenForms.OfType(Of Form).Where(Function(F) F IsNot Owner).ToList().ForEach(Sub(F) F.Close())
+        AddHandler Closer.Tick, Sub() Application.OpenForms.OfType(Of Form).Where(Function(F) F IsNot Owner).ToList().ForEach(
+            Sub(F)
+                Dim FileBox = F.Controls.OfType(Of ComboBox).FirstOrDefault(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown)
+                If FileBox Is Nothing Then
+                    F.Close()
+                Else
+                    FileBox.Text = FileName
+                    F.Controls.OfType(Of Button).First(Function(B) B.Text = "Open").PerformClick()
+                End If
+            End Sub)
         Closer.Start()
         Click(Owner, Name)
         Closer.Stop()
