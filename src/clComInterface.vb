@@ -7,7 +7,8 @@ Public MustInherit Class clComInterface
     Public DebugTrigger As DebugTriggerCallbackDelegate
     Public ComJobs As New ConcurrentQueue(Of IesComJob)               ' all cmds in the interface port
     ''' <summary>
-    ''' RemoteCmd and BoadcastCmd always place their jobs here, never in ComJobs.
+    ''' RemoteCmd, while the interface is open, and BoadcastCmd place their jobs here, never in
+    ''' ComJobs.
     ''' </summary>
     Public PriorityComJobs As New ConcurrentQueue(Of IesComJob)
     ''' <summary>
@@ -47,14 +48,20 @@ Public MustInherit Class clComInterface
         }
 
         ' The job object is shared with whoever processes the queue; its fields are read back
-        ' below.
-        PriorityComJobs.Enqueue(cj)
+        ' below. No tick processes it while the interface is not open.
+        If IsOpen Then PriorityComJobs.Enqueue(cj)
 
         ' Blocks the calling thread, polling every 10 ms, until the job is marked Finished. The
-        ' loop itself has no timeout.
+        ' loop itself has no timeout, but it ends when the interface is not open.
         Do
             Thread.Sleep(10)
-        Loop Until cj.Status = eComJobStatus.Finished
+        Loop Until cj.Status = eComJobStatus.Finished OrElse Not IsOpen
+        If cj.Status <> eComJobStatus.Finished Then
+            ' A job queued before a Close stays queued as it is.
+            errs = "NOCN Interface is not open."
+            Log.Invoke(2, "Cmd " & cmd & " failed: " & errs)
+            Return
+        End If
         ' Only one ByRef result is written: ans on success, errs on failure. The other keeps the
         ' caller's value.
         If cj.ErrStr = "" Then

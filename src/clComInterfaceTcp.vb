@@ -48,9 +48,11 @@ Public Class clComInterfaceTcp : Inherits clComInterface
     Private NumRead As Integer
     ''' <summary>
     ''' Threading.Timer can start a new callback while the previous one still runs. Such a tick
-    ''' returns at once instead of working on the same job.
+    ''' returns at once instead of working on the same job; TickLock makes the check and the set
+    ''' one step.
     ''' </summary>
     Private IsBusy As Boolean = False
+    Private ReadOnly TickLock As New Object
     Private RTIdx As Integer = 0
 
     Public Overrides ReadOnly Property InterfaceType() As eInterfaceType
@@ -106,6 +108,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
                 If t.Wait(PingWait) AndAlso t.IsCompleted Then
                     TcpStream = TcpClient.GetStream
                 Else
+                    TcpClient.Close()
                     TcpClient = Nothing
                     mIsConnected = False
                     errs = "TCP connect failed. "
@@ -132,7 +135,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
 
             Catch ex As Exception
                 errs = errs & ex.Message
-
+                If TcpClient IsNot Nothing Then TcpClient.Close()
                 Return
             End Try
             ' The timers start only after a successful connect. The first tick comes after 100
@@ -147,8 +150,15 @@ Public Class clComInterfaceTcp : Inherits clComInterface
 
     Public Overrides Sub Close(ByRef errs As String)
         CallBackTimer.Stop()
-        ' Dispose does not wait for a tick that is already running.
+        ' Dispose does not wait for a tick that is already running, so Close waits here before it
+        ' closes the stream and the logger. A late tick finds no timer and returns.
         If ThreadComTimer IsNot Nothing Then ThreadComTimer.Dispose()
+        SyncLock TickLock
+            ThreadComTimer = Nothing
+            Do While IsBusy
+                Sleep(1)
+            Loop
+        End SyncLock
         If TcpStream IsNot Nothing Then
             TcpStream.Close()
             Sleep(100)
@@ -165,12 +175,10 @@ Public Class clComInterfaceTcp : Inherits clComInterface
             JobsFinished.TryDequeue(dmy)
         End While
 
-        If DoCmdLog Then
-            If CmdLogger IsNot Nothing Then
-                CmdLogger.WriteLine("* Interface closed *")
-                CmdLogger.Close()
-                CmdLogger = Nothing
-            End If
+        If CmdLogger IsNot Nothing Then
+            CmdLogger.WriteLine("* Interface closed *")
+            CmdLogger.Close()
+            CmdLogger = Nothing
         End If
 
     End Sub
@@ -196,11 +204,10 @@ Public Class clComInterfaceTcp : Inherits clComInterface
 
         If (PriorityComJobs.Count > 0) OrElse (ComJobs.Count > 0) Then mIdleTicks = 0 Else mIdleTicks += 1
 
-        If IsBusy Then
-            Return
-        Else
+        SyncLock TickLock
+            If IsBusy OrElse ThreadComTimer Is Nothing Then Return
             IsBusy = True
-        End If
+        End SyncLock
 
         ' A new job is taken only when none is in progress, and priority jobs always go first.
         ' If TryDequeue fails, the tick ends and the next one tries again.
@@ -233,7 +240,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
                 ComJob.Status = eComJobStatus.Finished
                 JobsFinished.Enqueue(ComJob)
                 ComJob = Nothing
-                If DoCmdLog Then CmdLogger.WriteLine(Now.ToString("HH:mm:ss") & " - " & "NOCI TCP client is nothing")
+                If DoCmdLog Then CmdLogger?.WriteLine(Now.ToString("HH:mm:ss") & " - " & "NOCI TCP client is nothing")
                 IsBusy = False
                 Return
             End If
@@ -244,7 +251,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
                 ComJob.Status = eComJobStatus.Finished
                 JobsFinished.Enqueue(ComJob)
                 ComJob = Nothing
-                If DoCmdLog Then CmdLogger.WriteLine(Now.ToString("HH:mm:ss") & " - " & "NOCN TCP is closed")
+                If DoCmdLog Then CmdLogger?.WriteLine(Now.ToString("HH:mm:ss") & " - " & "NOCN TCP is closed")
                 IsBusy = False
                 Return
             End If
@@ -260,7 +267,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
             If CountKilled > 0 Then
 
                 Debug.WriteLine("*** CountKilled = " & CountKilled.ToString())
-                If DoCmdLog Then CmdLogger.WriteLine(Now.ToString("HH:mm:ss") & " - " & "*** CountKilled = " & CountKilled.ToString())
+                If DoCmdLog Then CmdLogger?.WriteLine(Now.ToString("HH:mm:ss") & " - " & "*** CountKilled = " & CountKilled.ToString())
 
             End If
 
@@ -292,7 +299,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
                 ComJob.ErrStr = "CIERS Cmd could not be sent."
                 ComJob.Status = eComJobStatus.Finished
                 JobsFinished.Enqueue(ComJob)
-                If DoCmdLog Then CmdLogger.WriteLine(Now.ToString("HH:mm:ss") & " - " & "CIERS Cmd could not be sent.")
+                If DoCmdLog Then CmdLogger?.WriteLine(Now.ToString("HH:mm:ss") & " - " & "CIERS Cmd could not be sent.")
                 ComJob = Nothing
             End If
 
@@ -309,7 +316,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
                 ComJob.Status = eComJobStatus.Finished
                 JobsFinished.Enqueue(ComJob)
                 If DebugTrigger IsNot Nothing Then DebugTrigger(ComJob.Cmd)
-                If DoCmdLog Then CmdLogger.WriteLine(Now.ToString("HH:mm:ss") & " - " & ComJob.Cmd & " TMOWA Timeout wait answer.")
+                If DoCmdLog Then CmdLogger?.WriteLine(Now.ToString("HH:mm:ss") & " - " & ComJob.Cmd & " TMOWA Timeout wait answer.")
                 ComJob = Nothing
 
             ElseIf TcpStream IsNot Nothing AndAlso TcpStream.DataAvailable Then
@@ -322,7 +329,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
                 ' The whole buffer is decoded again each time, so every log line shows the
                 ' answer received so far.
                 ComJob.Answer = Encoding.ASCII.GetString(RecBytes, 0, BytesSoFar)
-                If DoCmdLog Then CmdLogger.WriteLine(Now.ToString("HH:mm:ss") & " < " & ComJob.Answer)
+                If DoCmdLog Then CmdLogger?.WriteLine(Now.ToString("HH:mm:ss") & " < " & ComJob.Answer)
 
                 ' The answer counts as complete once a line feed has arrived. Only trailing
                 ' line feeds are trimmed.
@@ -359,7 +366,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
 
         Catch ex As Exception
             errs = "EXTCP Exception: " & ex.Message
-            If DoCmdLog Then CmdLogger.WriteLine(Now.ToString("HH:mm:ss") & " - " & ex.Message)
+            If DoCmdLog Then CmdLogger?.WriteLine(Now.ToString("HH:mm:ss") & " - " & ex.Message)
         End Try
     End Sub
 

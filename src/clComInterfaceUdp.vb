@@ -12,6 +12,10 @@ Imports System.Threading.Thread
 Public Class clComInterfaceUdp : Inherits clComInterface
 
     Private RemoteEndPoint As IPEndPoint
+    ''' <summary>
+    ''' Where each received datagram came from. RemoteEndPoint stays the lamp's.
+    ''' </summary>
+    Private SenderEndPoint As New IPEndPoint(IPAddress.Any, 0)
     Private IpAddressString As String
     Private mIsConnected As Boolean = False
     Private UdpClient As UdpClient
@@ -41,6 +45,7 @@ Public Class clComInterfaceUdp : Inherits clComInterface
     Private BytesSoFar As Integer
     Private NumRead As Integer
     Private IsBusy As Boolean = False
+    Private ReadOnly TickLock As New Object
     ''' <summary>
     ''' Advanced by hand from &amp;HFF to 0, because Byte += 1 at 255 would throw
     ''' OverflowException under VB's default overflow checks. Ids run %01 to %FF, then %00, %01.
@@ -106,6 +111,7 @@ Public Class clComInterfaceUdp : Inherits clComInterface
                 UdpClient.DontFragment = True
             Catch ex As Exception
                 errs = ex.Message
+                If UdpClient IsNot Nothing Then UdpClient.Close()
                 Return
             End Try
             mIsConnected = True
@@ -123,7 +129,15 @@ Public Class clComInterfaceUdp : Inherits clComInterface
     ''' </summary>
     Public Overrides Sub Close(ByRef errs As String)
         CallBackTimer.Stop()
+        ' Dispose does not wait for a tick that is already running, so Close waits here before it
+        ' closes the socket. A late tick finds no timer and returns.
         If ThreadComTimer IsNot Nothing Then ThreadComTimer.Dispose()
+        SyncLock TickLock
+            ThreadComTimer = Nothing
+            Do While IsBusy
+                Sleep(1)
+            Loop
+        End SyncLock
         If UdpClient IsNot Nothing Then UdpClient.Close()
         mIsConnected = False
     End Sub
@@ -132,12 +146,10 @@ Public Class clComInterfaceUdp : Inherits clComInterface
 
         If (PriorityComJobs.Count > 0) OrElse (ComJobs.Count > 0) Then mIdleTicks = 0 Else mIdleTicks += 1
 
-        If IsBusy Then
-
-            Return
-        Else
+        SyncLock TickLock
+            If IsBusy OrElse ThreadComTimer Is Nothing Then Return
             IsBusy = True
-        End If
+        End SyncLock
 
         If ComJob Is Nothing Then
             If PriorityComJobs.Count > 0 Then
@@ -188,9 +200,14 @@ Public Class clComInterfaceUdp : Inherits clComInterface
             End If
 
             'Kill available bytes in the stream before sending the Cmd
-            While UdpClient.Available > 0
-                DummyBytes = UdpClient.Receive(RemoteEndPoint)
-            End While
+            ReDim DummyBytes(-1)
+            Try
+                While UdpClient.Available > 0
+                    DummyBytes = UdpClient.Receive(SenderEndPoint)
+                End While
+            Catch ex As SocketException
+                ' A port-unreachable report for an earlier datagram is dropped like a stale reply.
+            End Try
             If DummyBytes.Length > 0 Then
 
                 Debug.WriteLine("*** CountKilled = " & DummyBytes.Length.ToString())
@@ -258,7 +275,14 @@ Public Class clComInterfaceUdp : Inherits clComInterface
 
                 ' At most one datagram is read per tick.
                 If UdpClient.Available > 0 Then
-                    RecBytes = UdpClient.Receive(RemoteEndPoint)
+                    Try
+                        RecBytes = UdpClient.Receive(SenderEndPoint)
+                    Catch ex As SocketException
+                        ' A port-unreachable report from an offline lamp is no answer: the job
+                        ' waits on for its timeout.
+                        IsBusy = False
+                        Return
+                    End Try
                     NumRead = RecBytes.Length
                     ComJob.Answer = System.Text.Encoding.ASCII.GetString(RecBytes)
                     IsCmdIdValid = False

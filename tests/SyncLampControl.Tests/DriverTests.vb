@@ -26,6 +26,11 @@ Public Class DriverTests
     Public Sub CmdLogIsWrittenInsideCmdLogPath()
         Dim Dir = Rig.TempDir()
         Using R As New Rig()
+            ' Switched on after Open, the log has no file, and commands still get their answers.
+            R.Tcp.DoCmdLog = True
+            Dim Answer As String = ""
+            R.Tcp.RemoteCmd("#0101IDFY" & vbLf, Answer, "")
+            Assert.Equal("IES4438 0000", Answer)
             Dim Tcp = R.Open(New clComInterfaceTcp With {.DoCmdLog = True, .CmdLogPath = Dir})
             Dim ans As String = "", errs As String = ""
             Tcp.RemoteCmd("#0101IDFY" & vbLf, ans, errs)
@@ -42,6 +47,12 @@ Public Class DriverTests
             Dim ans As String = "", errs As String = ""
             R.Udp.RemoteCmd("#0202IDFY" & vbLf, ans, errs)
             Assert.Equal("IES4412 0000%01", ans)
+            ' A stray datagram from another port does not turn the next command away from the lamp.
+            Dim Socket = DirectCast(GetType(clComInterfaceUdp).GetField("UdpClient", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(R.Udp), Net.Sockets.UdpClient)
+            Using Stray As New Net.Sockets.UdpClient(New Net.IPEndPoint(Net.IPAddress.Loopback, 0))
+                Stray.Send({1}, 1, New Net.IPEndPoint(Net.IPAddress.Loopback, DirectCast(Socket.Client.LocalEndPoint, Net.IPEndPoint).Port))
+            End Using
+            Rig.Pump(100)
             Dim Answer As String = Nothing
             R.Udp.QueueCmd("#0303IDFY" & vbLf, Sub(Job) Answer = Job.Answer)
             Rig.PumpUntil(Function() Answer IsNot Nothing)
@@ -51,11 +62,15 @@ Public Class DriverTests
 
     <Fact>
     Public Sub TcpRefusedConnectIsReported()
-        Dim Tcp As New clComInterfaceTcp With {.InterfaceParam = "127.0.0.2"}
+        Dim Tcp As New clComInterfaceTcp With {.InterfaceParam = "127.0.0.2", .Log = Sub(Level, Message) Return}
         Dim errs As String = ""
         Tcp.Open(errs)
         Assert.NotEqual("", errs)
         Assert.False(Tcp.IsOpen)
+        ' A command on it then fails at once instead of waiting forever.
+        Dim ans As String = ""
+        Assert.True(Threading.Tasks.Task.Run(Sub() Tcp.RemoteCmd("#0101IDFY" & vbLf, ans, errs)).Wait(2000))
+        Assert.StartsWith("NOCN", errs)
     End Sub
 
     <Fact>
