@@ -107,6 +107,8 @@ Public Class IesPipeClient
             mComJob.Answer = ""
             mComJob.ErrStr = "SEXC Exception in state " & mComJob.Status.ToString &
                 ". Message: " & SendException.Message
+            ' Reported once: the next job starts without it.
+            SendException = Nothing
             mComJob.Status = eComJobStatus.Finished
             mComJob.CompletionCallback(mComJob)
             mComJob = Nothing
@@ -183,8 +185,9 @@ Public Class IesPipeClient
                 mAnswer = AnswerLine.TrimEnd(ControlChars.Lf)
                 mIsAnswerAvail = True
             Else
-                ' Nothing means the server closed the pipe. The read task then ends and no further
-                ' answers arrive.
+                ' Nothing means the server closed the pipe. The read task then ends, and the job in
+                ' flight and any later one fail as disconnected.
+                mIsConnected = False
                 Exit While
             End If
             CancelToken.ThrowIfCancellationRequested()

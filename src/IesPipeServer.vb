@@ -47,7 +47,8 @@ Public Class IesPipeServer
         ' Valid only while a client is connected.
         If CmdPipe.IsConnected = False Then Throw New InvalidOperationException("Pipe is not connected.")
         AnswerWriter.AutoFlush = True
-        AnswerWriter.WriteLineAsync(Answer)
+        ' Written before returning, so a failed write throws to the caller.
+        AnswerWriter.WriteLine(Answer)
     End Sub
 
     Private Sub CmdServerTask(ByVal CancelToken As CancellationToken)
@@ -83,8 +84,9 @@ Public Class IesPipeServer
                     RaiseEvent CmdReceived(CurrCmd)
                 Catch ex As Exception
                     RaiseEvent StatusChanged("Server EXC: " & ex.Message)
+                    ' The pipe is dropped and the outer loop listens again on a fresh one.
                     CmdPipe.Dispose()
-                    CmdServer.Dispose()
+                    Exit While
                 End Try
             End While
         End While

@@ -5,21 +5,38 @@ Public Class PipeAndLogTests
     Public Sub PipeSendReceiveGetsTheServersAnswerAndRefusesASecondJobInFlight()
         Dim Name = "ies" & Guid.NewGuid().ToString("N")
         Dim Server As New IesPipeServer(Name)
-        AddHandler Server.CmdReceived, Sub(Cmd) Server.SendAnswer("ANS " & Cmd)
-        Dim Client As IesPipeClient = Nothing
+        AddHandler Server.CmdReceived, Sub(Cmd)
+                                           If Cmd = "FAIL" Then Throw New Exception("handler failed")
+                                           Server.SendAnswer("ANS " & Cmd)
+                                       End Sub
         ' The server creates its pipe on its own task, so the first tries may find none.
-        For Try1 = 1 To 10
-            Try
-                Client = New IesPipeClient(Name)
-                Exit For
-            Catch ex As Exception When Try1 < 10
-            End Try
-        Next
+        Dim Connect = Function() As IesPipeClient
+                          For Try1 = 1 To 10
+                              Try
+                                  Return New IesPipeClient(Name)
+                              Catch ex As Exception When Try1 < 10
+                              End Try
+                          Next
+                          Return Nothing
+                      End Function
+        Dim Client = Connect()
         Dim Done As IesComJob = Nothing
         Client.SendReceive(New IesComJob With {.Cmd = "PING", .Status = eComJobStatus.SendCmd, .TimeOut = 3000, .CompletionCallback = Sub(Job) Done = Job})
         Assert.Throws(Of InvalidOperationException)(Sub() Client.SendReceive(New IesComJob With {.Cmd = "PONG"}))
         Rig.PumpUntil(Function() Done IsNot Nothing)
         Assert.Equal("", Done.ErrStr)
+        Assert.Equal("ANS PING", Done.Answer)
+        ' A handler that throws drops the client: its job without a timeout fails as disconnected,
+        ' and the server listens again for the next client.
+        Done = Nothing
+        Client.SendReceive(New IesComJob With {.Cmd = "FAIL", .Status = eComJobStatus.SendCmd, .TimeOut = 0, .CompletionCallback = Sub(Job) Done = Job})
+        Rig.PumpUntil(Function() Done IsNot Nothing)
+        Assert.StartsWith("DISC", Done.ErrStr)
+        Client.Dispose()
+        Client = Connect()
+        Done = Nothing
+        Client.SendReceive(New IesComJob With {.Cmd = "PING", .Status = eComJobStatus.SendCmd, .TimeOut = 3000, .CompletionCallback = Sub(Job) Done = Job})
+        Rig.PumpUntil(Function() Done IsNot Nothing)
         Assert.Equal("ANS PING", Done.Answer)
         Server.Dispose()
         Client.Dispose()
