@@ -1,4 +1,4 @@
-Public Enum xxx_eDisplayState
+Public Enum eDisplayState
     Outdated = 0
     HasError = 2048
 
@@ -14,7 +14,7 @@ End Enum
 ''' <summary>
 ''' Powers of two, so flags combine with Or and are tested with And.
 ''' </summary>
-Public Enum xxx_eStatusBits
+Public Enum eStatusBits
     AnswerCorrupted = 1
     TemperatureWarning = 2
     OverTemperature = 4
