@@ -383,7 +383,7 @@ Public Class IES4438
 #End Region
 
 #Region "Lamp Communication"
-    Private Sub unused_GetBasicParams()    'Application requests basic lamp parameters
+    Private Sub GetBasicParams()    'Application requests basic lamp parameters
 
         Dim ans As String = ""
         Dim errs As String = ""
@@ -404,7 +404,7 @@ Public Class IES4438
 
     End Sub
 
-    Private Sub unused_SetBasicParams(ByVal P As Integer)    'Application requests basic lamp parameters
+    Private Sub SetBasicParams(ByVal P As Integer)    'Application requests basic lamp parameters
         Dim ans As String = ""
         Dim errs As String = ""
 

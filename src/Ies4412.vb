@@ -363,7 +363,7 @@ Public Class Ies4412
     ''' Reads the device config data (based on the x412 systems config read function).
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub unused_GetBasicParams()
+    Private Sub GetBasicParams()
         Dim ans As String = ""
         Dim errs As String = ""
 
@@ -378,7 +378,7 @@ Public Class Ies4412
     ''' Byte 0x08 (command) is fixed by config data length, in this case 0x1B = 27(dec).
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub unused_SetBasicParams()
+    Private Sub SetBasicParams()
         Dim ans As String = ""
         Dim errs As String = ""
         Dim Cmd As String

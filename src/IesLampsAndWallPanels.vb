@@ -397,7 +397,7 @@ Public Class Ies4416
         End Try
     End Sub
 
-    Private Sub unused_GetBasicParams()
+    Private Sub GetBasicParams()
         Dim Result As String = ""
         Dim ErrMsg As String = ""
 
@@ -405,7 +405,7 @@ Public Class Ies4416
         ReadConfig()
     End Sub
 
-    Private Sub unused_SetBasicParams()
+    Private Sub SetBasicParams()
         Dim Result As String = ""
         Dim ErrMsg As String = ""
 

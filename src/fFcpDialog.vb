@@ -68,7 +68,7 @@ Public Class fFcpDialog
         writer.Close()
     End Sub
 
-    Private Function Unused_FcpToXmlString(Fcp As FCP) As String
+    Private Function FcpToXmlString(Fcp As FCP) As String
         Dim Result As String = ""
 
         Result += "<FCP>" + vbCrLf
