@@ -21,7 +21,7 @@ Public Class IES4438
 
 #Region "Implement Interface"
 
-    WriteOnly Property Log1 As mLog Implements IesDevice.Log
+    WriteOnly Property LogTarget As mLog Implements IesDevice.Log
         Set(value As mLog)
             Log = value
         End Set

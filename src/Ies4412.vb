@@ -122,7 +122,7 @@ Public Class Ies4412
     Private GstsErrorCounter As Integer = 0
     Private mStatus As tStatus
     Private ComJob As IesComJob
-    Private SimulatedLightLevel4416 As Integer = 0
+    Private SimulatedLightLevel As Integer = 0
 
     Public Sub New(P As IniParams)
         mIniParams = P
@@ -244,17 +244,17 @@ Public Class Ies4412
                 ' The same off command is built as in BroadcastCmd, so both paths stay in step
                 ' when CmdFullLight changes.
                 sCmd = Configuration.CmdFullLight.Substring(0, 4) & "00" 'String " LAMP00"
-                SimulatedLightLevel4416 = 0
+                SimulatedLightLevel = 0
             Case eLightRequest.LowLight
-                SimulatedLightLevel4416 = 1
+                SimulatedLightLevel = 1
                 sCmd = Configuration.CmdSetupLight 'Übergabe aus configFile
             Case eLightRequest.FullLight
                 ' Full light maps to level 3, not 2. The simulated values 0, 1 and 3 are cast
                 ' directly to eLightLevel.
-                SimulatedLightLevel4416 = 3
+                SimulatedLightLevel = 3
                 sCmd = Configuration.CmdFullLight 'Übergabe aus configFile
             Case Else
-                SimulatedLightLevel4416 = 0
+                SimulatedLightLevel = 0
                 sCmd = "LAMP00" 'Cmd = 00 -> Lamp off
         End Select
         ComJob = New IesComJob
@@ -273,7 +273,7 @@ Public Class Ies4412
         ' with one.
         ComInterface.PriorityComJobs.Enqueue(ComJob)
         ' The level is set when the job is queued, not when the lamp answers.
-        mStatus.LightLevel = CType(SimulatedLightLevel4416, eLightLevel)
+        mStatus.LightLevel = CType(SimulatedLightLevel, eLightLevel)
 
     End Sub
 
@@ -319,9 +319,9 @@ Public Class Ies4412
                         ' "0A1F37..." gives bits 0x0A1F and a temperature of 0x37 = 55.
                         Dim StatusBits As UShort = UInt16.Parse(ComJob.Answer.Substring(0, 4), Globalization.NumberStyles.AllowHexSpecifier)
 
-                        Dim ttt As Byte
-                        If Byte.TryParse(ComJob.Answer.Substring(4, 2), Globalization.NumberStyles.AllowHexSpecifier, Nothing, ttt) Then
-                            mStatus.Temperature = ttt 'CmdCallback
+                        Dim TemperatureValue As Byte
+                        If Byte.TryParse(ComJob.Answer.Substring(4, 2), Globalization.NumberStyles.AllowHexSpecifier, Nothing, TemperatureValue) Then
+                            mStatus.Temperature = TemperatureValue 'CmdCallback
                             ' The warning threshold is strictly above 50, so a reading of 50
                             ' (0x32) gives no warning and 51 (0x33) does.
                             If mStatus.Temperature > 50 Then

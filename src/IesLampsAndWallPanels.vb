@@ -245,7 +245,7 @@ Public Class Ies4416
     ''' Status.LightLevel for this model comes from this value, which is the last commanded level.
     ''' The GSTS handling below never reads a light state back.
     ''' </summary>
-    Private SimulatedLightLevel4416 As Integer = 0
+    Private SimulatedLightLevel As Integer = 0
     Dim ComJob As IesComJob
 
     Private Sub SetLight(ByVal Level As eLightRequest) Implements IesLamp.SetLight
@@ -261,15 +261,15 @@ Public Class Ies4416
         Select Case Level
             Case eLightRequest.LightOff
                 Cmd = Configuration.CmdFullLight.Substring(0, 4) & "00"
-                SimulatedLightLevel4416 = 0
+                SimulatedLightLevel = 0
             Case eLightRequest.LowLight
-                SimulatedLightLevel4416 = 1
+                SimulatedLightLevel = 1
                 Cmd = Configuration.CmdSetupLight
             Case eLightRequest.FullLight
-                SimulatedLightLevel4416 = 3
+                SimulatedLightLevel = 3
                 Cmd = Configuration.CmdFullLight
             Case Else
-                SimulatedLightLevel4416 = 0
+                SimulatedLightLevel = 0
                 Cmd = "LAMP00"
         End Select
         ComJob = New IesComJob
@@ -288,7 +288,7 @@ Public Class Ies4416
         ComInterface.PriorityComJobs.Enqueue(ComJob)
         ' Set as soon as the job is queued, before any answer arrives. A command that later fails
         ' still leaves this level reported.
-        mStatus.LightLevel = SimulatedLightLevel4416
+        mStatus.LightLevel = SimulatedLightLevel
     End Sub
 
 
@@ -352,9 +352,9 @@ Public Class Ies4416
                         ' error, and no status field is updated.
                         Dim FatStatus As UShort = UShort.Parse(ComJob.Answer.Substring(0, 4), System.Globalization.NumberStyles.AllowHexSpecifier)
 
-                        Dim i8 As Byte
-                        If Byte.TryParse(ComJob.Answer.Substring(4, 2), Globalization.NumberStyles.AllowHexSpecifier, Nothing, i8) Then
-                            mStatus.Temperature = i8
+                        Dim ByteValue As Byte
+                        If Byte.TryParse(ComJob.Answer.Substring(4, 2), Globalization.NumberStyles.AllowHexSpecifier, Nothing, ByteValue) Then
+                            mStatus.Temperature = ByteValue
                             ' Hex "32" (50) gives no warning; "33" (51) does.
                             If mStatus.Temperature > 50 Then ' ">" because 50 would be too much, not the exact maximum!
                                 mStatus.IsTemperatureWarning = True
@@ -368,8 +368,8 @@ Public Class Ies4416
                             mHasCommunicationError = True
                         End If
 
-                        If Byte.TryParse(ComJob.Answer.Substring(6, 2), Globalization.NumberStyles.AllowHexSpecifier, Nothing, i8) Then
-                            mStatus.Battery = i8
+                        If Byte.TryParse(ComJob.Answer.Substring(6, 2), Globalization.NumberStyles.AllowHexSpecifier, Nothing, ByteValue) Then
+                            mStatus.Battery = ByteValue
                             ' Hex "23" (35) gives no warning; "22" (34) does.
                             If mStatus.Battery < 35 Then
                                 mStatus.IsBatteryWarning = True
