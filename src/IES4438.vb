@@ -234,9 +234,6 @@ Public Class IES4438
 
 
     Public Sub SetLight(ByVal Level As eLightRequest) Implements IesLamp.SetLight
-        Dim ans As String = ""
-        Dim errs As String = ""
-
         ' Until the next status answer arrives, Status reports outdated.
         IsStatusRefreshed = False
 
@@ -385,7 +382,6 @@ Public Class IES4438
 #Region "Lamp Communication"
     Private Sub GetBasicParams()    'Application requests basic lamp parameters
 
-        Dim ans As String = ""
         Dim errs As String = ""
 
         If IsSimulationMode Then
@@ -405,7 +401,6 @@ Public Class IES4438
     End Sub
 
     Private Sub SetBasicParams(ByVal P As Integer)    'Application requests basic lamp parameters
-        Dim ans As String = ""
         Dim errs As String = ""
 
         If IsSimulationMode Then

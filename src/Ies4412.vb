@@ -231,8 +231,6 @@ Public Class Ies4412
     ''' <remarks></remarks>'Level:0-2
     Sub SetLight(Level As eLightRequest) Implements IesLamp.SetLight
 
-        Dim ans As String = ""
-        Dim errs As String = ""
         Dim sCmd As String = "LAMP00" 'Cmd = 00 -> Lamp off
         ' Only selected lamps without a communication error get a job. Their light level is left
         ' unchanged.
@@ -364,9 +362,6 @@ Public Class Ies4412
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub GetBasicParams()
-        Dim ans As String = ""
-        Dim errs As String = ""
-
         If mHasCommunicationError Then Exit Sub
 
         ReadConfig()
@@ -555,8 +550,6 @@ Public Class Ies4412Config
     End Sub
 
     Public Sub WriteToFile(Filename As String)
-        Dim ConfigPathEndIndex As Integer = Filename.LastIndexOf("\"c)
-        Dim ConfigFileName As String = Filename.Substring(ConfigPathEndIndex + 1)
         ' ".xml" is appended to Filename, so the name is passed without an extension. An existing
         ' file of that name is overwritten.
         Dim Writer As New IO.StreamWriter(Filename & ".xml")

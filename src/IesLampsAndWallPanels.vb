@@ -249,8 +249,6 @@ Public Class Ies4416
     Dim ComJob As IesComJob
 
     Private Sub SetLight(ByVal Level As eLightRequest) Implements IesLamp.SetLight
-        Dim Result As String = ""
-        Dim ErrMsg As String = ""
         Dim Cmd As String = "LAMP00"
 
         ' Reset even when no command is sent. Status then reports IsOutDated until the next GSTS
@@ -398,9 +396,6 @@ Public Class Ies4416
     End Sub
 
     Private Sub GetBasicParams()
-        Dim Result As String = ""
-        Dim ErrMsg As String = ""
-
         If mHasCommunicationError Then Exit Sub
         ReadConfig()
     End Sub
@@ -413,7 +408,7 @@ Public Class Ies4416
         ReadConfig()
         Dim Out As String = ""
         With DeviceConfig
-            Out = CShort(&H1B).ToString("X02") 'Version Number
+            Out = (&H1B).ToString("X02") 'Version Number
             Out &= .SyncEdge.ToString("X02")
             Out &= .SyncMode.ToString("X02")
             Out &= .SyncFrequency.ToString("X02")
@@ -551,8 +546,6 @@ Public Class Ies4416Config
         Comments = ""
     End Sub
     Public Sub WriteToFile(ByVal Filename As String)
-        Dim Delimit As Integer = Filename.LastIndexOf("\"c)
-        Dim Filename2 As String = Filename.Substring(Delimit + 1)
         ' ".xml" is always appended to the given name. An existing file of that name is
         ' overwritten.
         Dim SW As New IO.StreamWriter(Filename & ".xml")
@@ -788,8 +781,6 @@ Public Class Ies4432
     End Function
 
     Private Sub SetLight(ByVal Level As eLightRequest) Implements IesLamp.SetLight
-        Dim Result As String = ""
-        Dim ErrMsg As String = ""
         Dim Cmd As String = "CLMP00"
         IsStatusRefreshed = False
         ' Unlike model 4416, Status.LightLevel is not set here. It comes only from the lamp state

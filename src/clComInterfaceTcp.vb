@@ -36,9 +36,6 @@ Public Class clComInterfaceTcp : Inherits clComInterface
 
     Private TimeoutCounter As Integer
 
-    'Profiling
-    Private b As Integer
-
     ''' <summary>
     ''' The VB bound is the upper index, so this holds 257 bytes. BytesSoFar carries a partial
     ''' answer across ticks until a line feed arrives.
@@ -261,7 +258,7 @@ Public Class clComInterfaceTcp : Inherits clComInterface
             ' Bytes still pending here can only be a late answer to an earlier command.
             ' Reading them off keeps them from being taken as the answer to this one.
             Do While TcpStream.DataAvailable
-                b = TcpStream.ReadByte()
+                TcpStream.ReadByte()
                 CountKilled += 1
             Loop
             If CountKilled > 0 Then

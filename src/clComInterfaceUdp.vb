@@ -34,9 +34,6 @@ Public Class clComInterfaceUdp : Inherits clComInterface
     Private Stpw As New Stopwatch
     Private TimeoutCounter As Integer
 
-    'Profiling
-    Private b As Integer
-
     Private RecBytes() As Byte
     ''' <summary>
     ''' Starts as an empty array so the Length check works before any datagram has been drained.
