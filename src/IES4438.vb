@@ -261,7 +261,7 @@ Public Class IES4438
             If mSelected Then
                 ComJob = New IesComJob
                 ComJob.Answer = ""
-                ComJob.TimeOut = 1000
+                ComJob.TimeOut = CInt(GlobalConst.DefaultAnswerTimeout)
                 ComJob.ProcessTag = 0
                 ComJob.ErrStr = ""
                 ComJob.CompletionCallback = AddressOf CmdCompletionCallback
@@ -282,7 +282,7 @@ Public Class IES4438
             If mSelected Then
                 ComJob = New IesComJob
                 ComJob.Answer = ""
-                ComJob.TimeOut = 1000
+                ComJob.TimeOut = CInt(GlobalConst.DefaultAnswerTimeout)
                 ComJob.ProcessTag = 0
                 ComJob.ErrStr = ""
                 ComJob.CompletionCallback = AddressOf CmdCompletionCallback

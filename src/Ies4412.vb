@@ -257,7 +257,7 @@ Public Class Ies4412
         End Select
         ComJob = New IesComJob
         ComJob.Answer = ""
-        ComJob.TimeOut = 300
+        ComJob.TimeOut = CInt(GlobalConst.DefaultAnswerTimeoutUdp)
         ComJob.UdpRetries = 2
         ComJob.ProcessTag = 0
         ComJob.ErrStr = ""
@@ -279,7 +279,7 @@ Public Class Ies4412
         If mSelected Then '$<Get Device Status ... 
             ComJob = New IesComJob
             ComJob.Answer = ""
-            ComJob.TimeOut = 300
+            ComJob.TimeOut = CInt(GlobalConst.DefaultAnswerTimeoutUdp)
             ComJob.UdpRetries = 1
             ComJob.ProcessTag = 0
             ComJob.ErrStr = ""

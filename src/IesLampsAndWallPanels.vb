@@ -272,7 +272,7 @@ Public Class Ies4416
         End Select
         ComJob = New IesComJob
         ComJob.Answer = ""
-        ComJob.TimeOut = 300
+        ComJob.TimeOut = CInt(GlobalConst.DefaultAnswerTimeoutUdp)
         ComJob.UdpRetries = 2
         ComJob.ProcessTag = 0
         ComJob.ErrStr = ""
@@ -294,7 +294,7 @@ Public Class Ies4416
         If mSelected Then
             ComJob = New IesComJob
             ComJob.Answer = ""
-            ComJob.TimeOut = 300
+            ComJob.TimeOut = CInt(GlobalConst.DefaultAnswerTimeoutUdp)
             ComJob.UdpRetries = 1 ' give faster response...
             ComJob.ProcessTag = 0
             ComJob.ErrStr = ""
@@ -804,7 +804,7 @@ Public Class Ies4432
         If mSelected Then
             ComJob = New IesComJob
             ComJob.Answer = ""
-            ComJob.TimeOut = 1000
+            ComJob.TimeOut = CInt(GlobalConst.DefaultAnswerTimeout)
             ComJob.ProcessTag = 0 'KEEP this4 All NON-Status commands!
             ComJob.ErrStr = ""
             ComJob.CompletionCallback = AddressOf CmdCompletionCallback
@@ -820,7 +820,7 @@ Public Class Ies4432
         If mSelected Then
             ComJob = New IesComJob
             ComJob.Answer = ""
-            ComJob.TimeOut = 1000
+            ComJob.TimeOut = CInt(GlobalConst.DefaultAnswerTimeout)
             ComJob.ErrStr = ""
             ComJob.CompletionCallback = AddressOf CmdCompletionCallback
             ComJob.Cmd = "#" & Serial & "GSTS" + vbLf
