@@ -210,14 +210,12 @@ Public Class clComInterfaceTcp : Inherits clComInterface
         ' If TryDequeue fails, the tick ends and the next one tries again.
         If ComJob Is Nothing Then
             If PriorityComJobs.Count > 0 Then
-                If PriorityComJobs.TryDequeue(ComJob) = True Then
-                Else
+                If Not PriorityComJobs.TryDequeue(ComJob) Then
                     IsBusy = False
                     Return
                 End If
             ElseIf ComJobs.Count > 0 Then
-                If ComJobs.TryDequeue(ComJob) = True Then
-                Else
+                If Not ComJobs.TryDequeue(ComJob) Then
                     IsBusy = False
                     Return
                 End If

@@ -150,8 +150,7 @@ Public Class clComInterfaceUdp : Inherits clComInterface
 
         If ComJob Is Nothing Then
             If PriorityComJobs.Count > 0 Then
-                If PriorityComJobs.TryDequeue(ComJob) = True Then
-                Else
+                If Not PriorityComJobs.TryDequeue(ComJob) Then
                     IsBusy = False
                     Return
                 End If
@@ -166,8 +165,7 @@ Public Class clComInterfaceUdp : Inherits clComInterface
                 CmdIdStr = "%" & CmdId.ToString("X02")
                 CmdSentCounter = 0
             ElseIf ComJobs.Count > 0 Then
-                If ComJobs.TryDequeue(ComJob) = True Then
-                Else
+                If Not ComJobs.TryDequeue(ComJob) Then
                     IsBusy = False
                     Return
                 End If
