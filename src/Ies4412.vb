@@ -351,7 +351,7 @@ Public Class Ies4412
         Catch ex As Exception
             ' A parse exception, such as a status answer that is not hex, flags the error like a
             ' failed job.
-            Log.Invoke(2, "Exception in Lamp-CmdCallback: " & ex.Message & Chr(13) & Chr(10))
+            Log.Invoke(2, "Exception in Lamp-CmdCallback: " & ex.Message & vbCrLf)
             mHasCommunicationError = True
             ComJob.Status = eComJobStatus.Idle
         End Try
