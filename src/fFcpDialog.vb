@@ -54,7 +54,7 @@ Public Class fFcpDialog
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         GetFcpListFromGui()
-        Dim xmlwriter As XmlSerializer
+        Dim Serializer As XmlSerializer
 
         SaveFileDialog1.FileName = System.Windows.Forms.Application.StartupPath
         If SaveFileDialog1.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then
@@ -62,8 +62,8 @@ Public Class fFcpDialog
         End If
 
         Dim writer As StreamWriter = New StreamWriter(SaveFileDialog1.FileName)
-        xmlwriter = New XmlSerializer(GetType(FCP()))
-        xmlwriter.Serialize(writer, FcpList)
+        Serializer = New XmlSerializer(GetType(FCP()))
+        Serializer.Serialize(writer, FcpList)
 
         writer.Close()
     End Sub
@@ -99,11 +99,11 @@ Public Class fFcpDialog
         End If
 
         Dim reader As StreamReader = New StreamReader(OpenFileDialog1.FileName)
-        Dim xmlreader As XmlSerializer = New XmlSerializer(GetType(FCP()))
+        Dim Deserializer As XmlSerializer = New XmlSerializer(GetType(FCP()))
         ' The loaded file replaces the whole list, and its Id values are shown unchanged until the
         ' grid is read back. A file that is not an FCP list is reported and changes nothing.
         Try
-            Me.FcpList = DirectCast(xmlreader.Deserialize(reader), FCP())
+            Me.FcpList = DirectCast(Deserializer.Deserialize(reader), FCP())
         Catch ex As Exception
             MsgBox("Failed: " + ex.Message)
             Exit Sub
